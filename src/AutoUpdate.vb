@@ -319,7 +319,7 @@ Public Class AutoUpdate
 
     Private Sub get_serverurl()
 
-        address = "http://www.update.example/app/"   '定义升级包发布地址(一定是一个HTTP地址)，要确保此地址正确可用 
+        address = My.Settings.ServerUrl   '定义升级包发布地址(一定是一个HTTP地址)，要确保此地址正确可用 
 
     End Sub
 

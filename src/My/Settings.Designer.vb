@@ -43,6 +43,16 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        '升级包发布地址，可在 WindowsApplication1.exe.config 中修改
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.update.example/app/")> _
+        Public ReadOnly Property ServerUrl() As String
+            Get
+                Return CType(Me("ServerUrl"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
