@@ -1,0 +1,64 @@
+Imports System.Net
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' 把编译好的更新程序装进临时文件夹，在 Mono 下作为子进程启动，并通过 X 窗口名查看、点击它的控件
+''' </summary>
+Module Install
+
+    Private ReadOnly BuildDir As String = AppDomain.CurrentDomain.BaseDirectory
+
+    ''' <summary>新建安装文件夹：更新程序、它的库和配置，ServerUrl 指向 serverUrl</summary>
+    Function NewFolder(ByVal serverUrl As String) As String
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "install-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        For Each file As String In IO.Directory.GetFiles(BuildDir)
+            Dim name As String = IO.Path.GetFileName(file)
+            If name.StartsWith("WindowsApplication1.exe") Or (name.StartsWith("System.") And name.EndsWith(".dll")) Then
+                IO.File.Copy(file, IO.Path.Combine(folder, name))
+            End If
+        Next
+        Dim config As String = IO.Path.Combine(folder, "WindowsApplication1.exe.config")
+        IO.File.WriteAllText(config, Regex.Replace(IO.File.ReadAllText(config), "<value>.*</value>", "<value>" & serverUrl & "</value>"))
+        Return folder
+    End Function
+
+    Function FreePort() As Integer
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+    End Function
+
+    ''' <summary>像用户一样启动更新程序：mono，MONO_IOMAP=all，从安装文件夹</summary>
+    Function StartUpdater(ByVal folder As String) As Process
+        Dim info As New ProcessStartInfo("mono", "WindowsApplication1.exe")
+        info.WorkingDirectory = folder
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(info)
+    End Function
+
+    ''' <summary>名为 name 的 X 窗口（控件的文字）的 id，等到 seconds 秒为止；没有时为 Nothing</summary>
+    Function WaitForWindow(ByVal name As String, ByVal seconds As Integer) As String
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do
+            Dim info As New ProcessStartInfo("xwininfo", "-root -tree")
+            info.UseShellExecute = False
+            info.RedirectStandardOutput = True
+            info.StandardOutputEncoding = Text.Encoding.UTF8
+            info.EnvironmentVariables("LANG") = "C.UTF-8"
+            Dim tree As String = Process.Start(info).StandardOutput.ReadToEnd()
+            Dim found As Match = Regex.Match(tree, "(0x[0-9a-f]+) """ & Regex.Escape(name) & """:")
+            If found.Success Then Return found.Groups(1).Value
+            Threading.Thread.Sleep(200)
+        Loop While Now < until
+        Return Nothing
+    End Function
+
+    Sub Click(ByVal window As String)
+        Process.Start("xdotool", "mousemove --window " & window & " 10 10 click 1").WaitForExit()
+    End Sub
+
+End Module
