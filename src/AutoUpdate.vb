@@ -255,7 +255,7 @@ Public Class AutoUpdate
     End Sub
 
     Private Function PathWithin(ByVal baseDir As String, ByVal relative As String) As String
-        Dim root As String = IO.Path.GetFullPath(baseDir).TrimEnd("\"c) & "\"
+        Dim root As String = IO.Path.GetFullPath(baseDir).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
         Dim full As String = IO.Path.GetFullPath(baseDir & "\" & relative)
         If Not full.StartsWith(root, StringComparison.OrdinalIgnoreCase) Then
             Throw New IO.IOException("文件路径不在目标文件夹内: " & relative)

@@ -1,5 +1,5 @@
 ''' <summary>
-''' 更新程序的作业：启动后检查失败并可取消
+''' 更新程序的作业：启动后检查失败并可取消；下载较新的文件、更新并启动应用程序；已是最新版时什么也不改
 ''' </summary>
 Public Class AutoUpdateTests
 
@@ -14,5 +14,85 @@ Public Class AutoUpdateTests
             If Not updater.HasExited Then updater.Kill()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub DownloadsWhatIsNewerInstallsItAndStartsTheApplication()
+        Dim port As Integer = Install.FreePort()
+        Dim folder As String = Install.NewFolder("http://127.0.0.1:" & port & "/")
+        IO.File.Copy(Install.StandIn("old"), IO.Path.Combine(folder, "SX百宝箱.exe"))
+        Place(folder, "readme.txt", "old", 0)
+        Place(folder, "current.txt", "current", 0)
+        Dim site As String = NewSite()
+        Place(site, "readme.txt", "new", 1)
+        Place(site, "current.txt", "current", -1)
+        Dim log As New List(Of String)
+        Dim server As Process = Install.StartSite(site, port, log)
+        Dim updater As Process = Install.StartUpdater(folder)
+        Try
+            Dim output As Task(Of String) = updater.StandardOutput.ReadToEndAsync()
+            Assert.True(updater.WaitForExit(60000))
+            Assert.Equal("2.0.0.0", FileVersionInfo.GetVersionInfo(IO.Path.Combine(folder, "SX百宝箱.exe")).FileVersion)
+            Assert.Equal("new", IO.File.ReadAllText(IO.Path.Combine(folder, "readme.txt")))
+            Assert.DoesNotContain(Requests(log), Function(line) line.Contains("/current.txt"))
+            Assert.False(IO.Directory.Exists(IO.Path.Combine(folder, "temp")))
+            Assert.True(output.Wait(10000))
+            Assert.Contains(" 2.0.0.0", output.Result)
+        Finally
+            If Not updater.HasExited Then updater.Kill()
+            server.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaysTheVersionIsCurrentAndChangesNothing()
+        Dim port As Integer = Install.FreePort()
+        Dim folder As String = Install.NewFolder("http://127.0.0.1:" & port & "/")
+        IO.File.Copy(Install.StandIn("new"), IO.Path.Combine(folder, "SX百宝箱.exe"))
+        Place(folder, "readme.txt", "same", 0)
+        Dim site As String = NewSite()
+        Place(site, "readme.txt", "same", -1)
+        Dim before As String = Listing(folder)
+        Dim log As New List(Of String)
+        Dim server As Process = Install.StartSite(site, port, log)
+        Dim updater As Process = Install.StartUpdater(folder)
+        Try
+            Assert.NotNull(Install.WaitForWindow("WindowsApplication1", 30))   '消息框的标题
+            Assert.NotNull(Install.WaitForWindow("正在检查可用更新...", 1))
+            Install.Click(Install.WaitForWindow("OK", 1))
+            Assert.True(updater.WaitForExit(30000))
+            Assert.Equal(1, Requests(log).Count)
+            Assert.Contains("/UpdateList.xml", Requests(log)(0))
+            Assert.Equal(before, Listing(folder))
+        Finally
+            If Not updater.HasExited Then updater.Kill()
+            server.Kill()
+        End Try
+    End Sub
+
+    ''' <summary>更新网站的文件夹，已放入新版本的替身程序</summary>
+    Private Shared Function NewSite() As String
+        Dim site As String = IO.Path.Combine(IO.Path.GetTempPath(), "site-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(site)
+        IO.File.Copy(Install.StandIn("new"), IO.Path.Combine(site, "SX百宝箱.exe"))
+        Return site
+    End Function
+
+    ''' <summary>写入文本文件，修改时间为现在加 days 天</summary>
+    Private Shared Sub Place(ByVal folder As String, ByVal name As String, ByVal text As String, ByVal days As Integer)
+        IO.File.WriteAllText(IO.Path.Combine(folder, name), text)
+        IO.File.SetLastWriteTime(IO.Path.Combine(folder, name), Now.AddDays(days))
+    End Sub
+
+    Private Shared Function Requests(ByVal log As List(Of String)) As List(Of String)
+        SyncLock log
+            Return log.Where(Function(line) line IsNot Nothing AndAlso line.Contains("""GET ")).ToList()
+        End SyncLock
+    End Function
+
+    ''' <summary>文件夹中每一项的名字、长度和修改时间</summary>
+    Private Shared Function Listing(ByVal folder As String) As String
+        Return String.Join(vbLf, IO.Directory.GetFileSystemEntries(folder).OrderBy(Function(entry) entry).Select(
+            Function(entry) entry & " " & If(IO.File.Exists(entry), New IO.FileInfo(entry).Length, -1) & " " & IO.File.GetLastWriteTime(entry).Ticks))
+    End Function
 
 End Class

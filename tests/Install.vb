@@ -23,6 +23,11 @@ Module Install
         Return folder
     End Function
 
+    ''' <summary>替身程序（old 或 new 版本）的路径</summary>
+    Function StandIn(ByVal build As String) As String
+        Return IO.Path.Combine(BuildDir, build, "SX百宝箱.exe")
+    End Function
+
     Function FreePort() As Integer
         Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
         listener.Start()
@@ -38,6 +43,23 @@ Module Install
         info.RedirectStandardOutput = True
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         Return Process.Start(info)
+    End Function
+
+    ''' <summary>启动替身更新网站，返回时已在 port 上监听；log 收集它记下的请求</summary>
+    Function StartSite(ByVal folder As String, ByVal port As Integer, ByVal log As List(Of String)) As Process
+        Dim info As New ProcessStartInfo("python3", """" & IO.Path.Combine(BuildDir, "update_site.py") & """ """ & folder & """ " & port)
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        Dim site As Process = Process.Start(info)
+        AddHandler site.ErrorDataReceived, Sub(sender, e)
+                                               SyncLock log
+                                                   log.Add(e.Data)
+                                               End SyncLock
+                                           End Sub
+        site.BeginErrorReadLine()
+        site.StandardOutput.ReadLine()
+        Return site
     End Function
 
     ''' <summary>名为 name 的 X 窗口（控件的文字）的 id，等到 seconds 秒为止；没有时为 Nothing</summary>
