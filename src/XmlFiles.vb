@@ -61,9 +61,7 @@ Public Class XmlFiles
     ''' <remarks></remarks>
     Function GetNodeValue(ByVal xPath As String) As String
         Dim xNode As XmlNode = SelectSingleNode(xPath) '此函数，从基类派生而来
-        ' SelectSingleNode returns Nothing when the path matches no node, so a missing path throws
-        ' NullReferenceException here.
-        Return xNode.InnerText
+        Return xNode?.InnerText
 
     End Function
 
@@ -74,9 +72,8 @@ Public Class XmlFiles
     ''' <returns></returns>
     ''' <remarks></remarks>
     Function GetNodeList(ByVal xPath As String) As XmlNodeList
-        ' Only direct children of the first match are returned, not deeper descendants. A path
-        ' that matches nothing throws NullReferenceException.
-        Dim xNodelist As XmlNodeList = SelectSingleNode(xPath).ChildNodes
+        ' Only direct children of the first match are returned, not deeper descendants.
+        Dim xNodelist As XmlNodeList = SelectSingleNode(xPath)?.ChildNodes
         Return xNodelist
     End Function
 

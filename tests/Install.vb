@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Text.RegularExpressions
-
 ''' <summary>
 ''' 把编译好的更新程序装进临时文件夹，在 Mono 下作为子进程启动，并通过 X 窗口名查看、点击它的控件
 ''' </summary>
