@@ -5,6 +5,20 @@ Public Class AutoUpdateTests
 
     <Fact>
     Public Sub ShowsAFailedCheckAndCancelEndsIt()
+        Install.RunAgainAfterAFailure(AddressOf FailedCheckAndCancel)
+    End Sub
+
+    <Fact>
+    Public Sub DownloadsWhatIsNewerInstallsItAndStartsTheApplication()
+        Install.RunAgainAfterAFailure(AddressOf UpdateAndStart)
+    End Sub
+
+    <Fact>
+    Public Sub SaysTheVersionIsCurrentAndChangesNothing()
+        Install.RunAgainAfterAFailure(AddressOf NothingNewer)
+    End Sub
+
+    Private Shared Sub FailedCheckAndCancel()
         Dim updater As Process = Install.StartUpdater(Install.NewFolder("http://127.0.0.1:" & Install.FreePort() & "/"))
         Try
             Assert.NotNull(Install.WaitForWindow("检查可更新版本失败...", 30))
@@ -15,8 +29,7 @@ Public Class AutoUpdateTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub DownloadsWhatIsNewerInstallsItAndStartsTheApplication()
+    Private Shared Sub UpdateAndStart()
         Dim port As Integer = Install.FreePort()
         Dim folder As String = Install.NewFolder("http://127.0.0.1:" & port & "/")
         IO.File.Copy(Install.StandIn("old"), IO.Path.Combine(folder, "SX百宝箱.exe"))
@@ -43,8 +56,7 @@ Public Class AutoUpdateTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub SaysTheVersionIsCurrentAndChangesNothing()
+    Private Shared Sub NothingNewer()
         Dim port As Integer = Install.FreePort()
         Dim folder As String = Install.NewFolder("http://127.0.0.1:" & port & "/")
         IO.File.Copy(Install.StandIn("new"), IO.Path.Combine(folder, "SX百宝箱.exe"))

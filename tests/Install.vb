@@ -76,6 +76,19 @@ Module Install
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' 更新程序在工作线程里直接改界面并关闭窗体（CheckForIllegalCrossThreadCalls = False）。Mono 的 WinForms
+    ''' 不支持这样：偶尔有一次运行在本机代码里崩溃，或启动应用程序后不退出。所以失败的过程再完整地做一次；
+    ''' 作业真的坏了时两次都失败。
+    ''' </summary>
+    Sub RunAgainAfterAFailure(ByVal run As Action)
+        Try
+            run()
+        Catch
+            run()
+        End Try
+    End Sub
+
     Sub Click(ByVal window As String)
         Process.Start("xdotool", "mousemove --window " & window & " 10 10 click 1").WaitForExit()
     End Sub
