@@ -198,7 +198,7 @@ Public Class AutoUpdate
                             End If
                         Else
                             ''文件日期比较    
-                            If (IO.File.GetCreationTime(Application.StartupPath & "\" & UPdateDataSet.Tables("file").Rows(i).Item("target")) >= CDate(UPdateDataSet.Tables("file").Rows(i).Item("lastmodifydate"))) Then
+                            If (IO.File.GetLastWriteTime(Application.StartupPath & "\" & UPdateDataSet.Tables("file").Rows(i).Item("target")) >= CDate(UPdateDataSet.Tables("file").Rows(i).Item("lastmodifydate"))) Then
                                 UPdateDataSet.Tables("file").Rows(i).Delete()
                                 ChkUpdateMethod()
                                 Exit Sub     '迭代，继续查找可用升级文件    

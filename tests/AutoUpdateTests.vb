@@ -60,9 +60,9 @@ Public Class AutoUpdateTests
         Dim port As Integer = Install.FreePort()
         Dim folder As String = Install.NewFolder("http://127.0.0.1:" & port & "/")
         IO.File.Copy(Install.StandIn("new"), IO.Path.Combine(folder, "SX百宝箱.exe"))
-        Place(folder, "readme.txt", "same", 0)
+        Place(folder, "readme.txt", "same", 2)   '写入晚于创建，像上次运行覆盖过的文件
         Dim site As String = NewSite()
-        Place(site, "readme.txt", "same", -1)
+        Place(site, "readme.txt", "same", 1)
         Dim before As String = Listing(folder)
         Dim log As New List(Of String)
         Dim server As Process = Install.StartSite(site, port, log)
