@@ -64,6 +64,7 @@ Public Class AutoUpdate
         If UPdateDataSet.Tables("file").Rows.Count = 0 Then
             MsgBox("您目前的版本已经是最新版,不需要升级。")
             Me.Close()
+            Application.Exit()   '退出自身
             Exit Sub
         End If
         Me.Label2.Text = "当前版本：" & Getcurversion(Application.StartupPath & "\" & UPdateDataSet.Tables("file").Rows(0).Item("target"))
@@ -293,11 +294,12 @@ Public Class AutoUpdate
 
 #Region "界面和事件  ,仅供参考"
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        If t.ThreadState = Threading.ThreadState.Running Or t.ThreadState = Threading.ThreadState.WaitSleepJoin Then
+        If t IsNot Thread.CurrentThread And (t.ThreadState = Threading.ThreadState.Running Or t.ThreadState = Threading.ThreadState.WaitSleepJoin) Then
             e.Cancel = True
+        Else
+            '强制释放资源    
+            Dispose()
         End If
-        '强制释放资源    
-        Dispose()
     End Sub
     ''用于检查是否重复执行该程序
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

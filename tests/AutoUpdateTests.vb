@@ -1,10 +1,10 @@
 ''' <summary>
-''' 更新程序的作业：启动后检查失败并可取消；下载较新的文件、更新并启动应用程序；已是最新版时什么也不改
+''' 更新程序的作业：检查时窗口关不掉，检查失败后可取消；下载较新的文件、更新并启动应用程序；已是最新版时什么也不改
 ''' </summary>
 Public Class AutoUpdateTests
 
     <Fact>
-    Public Sub ShowsAFailedCheckAndCancelEndsIt()
+    Public Sub KeepsItsWindowWhileCheckingShowsAFailedCheckAndCancelEndsIt()
         Install.RunAgainAfterAFailure(AddressOf FailedCheckAndCancel)
     End Sub
 
@@ -19,13 +19,20 @@ Public Class AutoUpdateTests
     End Sub
 
     Private Shared Sub FailedCheckAndCancel()
-        Dim updater As Process = Install.StartUpdater(Install.NewFolder("http://127.0.0.1:" & Install.FreePort() & "/"))
+        Dim site As New Sockets.TcpListener(IPAddress.Loopback, 0)   '接受连接但不应答，检查就一直进行到它停下
+        site.Start()
+        Dim updater As Process = Install.StartUpdater(Install.NewFolder("http://127.0.0.1:" & CType(site.LocalEndpoint, IPEndPoint).Port & "/"))
         Try
+            Assert.NotNull(Install.WaitForWindow("正在检查可用更新...", 30))
+            Install.CloseWindow(Install.WaitForWindow("自动更新程序www.update.example", 1))   '检查进行中关窗口：窗口不关
+            Threading.Thread.Sleep(2000)
+            site.Stop()
             Assert.NotNull(Install.WaitForWindow("检查可更新版本失败...", 30))
             Install.Click(Install.WaitForWindow("取消", 5))
             Assert.True(updater.WaitForExit(20000))
         Finally
             If Not updater.HasExited Then updater.Kill()
+            site.Stop()
         End Try
     End Sub
 

@@ -93,4 +93,33 @@ Module Install
         Process.Start("xdotool", "mousemove --window " & window & " 10 10 click 1").WaitForExit()
     End Sub
 
+    ''' <summary>像窗口管理器的关闭按钮一样，给窗口发送 WM_DELETE_WINDOW</summary>
+    Sub CloseWindow(ByVal window As String)
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        Dim message As New XClientMessageEvent With {.type = 33, .format = 32, .data = New IntPtr(16) {}}   '33: ClientMessage
+        message.window = New IntPtr(Convert.ToInt64(window, 16))
+        message.message_type = XInternAtom(display, "WM_PROTOCOLS", False)
+        message.data(0) = XInternAtom(display, "WM_DELETE_WINDOW", False)
+        XSendEvent(display, message.window, False, IntPtr.Zero, message)
+        XCloseDisplay(display)
+    End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal name As IntPtr) As IntPtr
+    Private Declare Function XInternAtom Lib "libX11.so.6" (ByVal display As IntPtr, ByVal name As String, ByVal onlyIfExists As Boolean) As IntPtr
+    Private Declare Function XSendEvent Lib "libX11.so.6" (ByVal display As IntPtr, ByVal window As IntPtr, ByVal propagate As Boolean, ByVal mask As IntPtr, ByRef message As XClientMessageEvent) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal display As IntPtr) As Integer
+
+    ''' <summary>XClientMessageEvent，data 补足到 XEvent 的大小</summary>
+    <StructLayout(LayoutKind.Sequential)>
+    Private Structure XClientMessageEvent
+        Dim type As Integer
+        Dim serial As IntPtr
+        Dim send_event As Integer
+        Dim display As IntPtr
+        Dim window As IntPtr
+        Dim message_type As IntPtr
+        Dim format As Integer
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=17)> Dim data() As IntPtr
+    End Structure
+
 End Module
