@@ -107,6 +107,7 @@ Public Class AutoUpdate
             Me.LblStatus.Text = "检查可更新版本失败..."
             Exit Sub
         End If
+        If UPdateDataSet.Tables("file").Rows.Count = 0 Then Exit Sub   '已是最新版
         Try
             For i = 0 To UPdateDataSet.Tables("file").Rows.Count - 1
                 downurladdress = address + UPdateDataSet.Tables("file").Rows(i).Item("target").ToString

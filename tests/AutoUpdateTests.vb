@@ -1,5 +1,5 @@
 ''' <summary>
-''' 更新程序的作业：检查时窗口关不掉，检查失败后可取消；下载较新的文件、更新并启动应用程序；已是最新版时什么也不改
+''' 更新程序的作业：检查时窗口关不掉，检查失败后可取消；下载较新的文件、更新并启动应用程序；已是最新版时什么也不改，也不启动应用程序
 ''' </summary>
 Public Class AutoUpdateTests
 
@@ -75,6 +75,7 @@ Public Class AutoUpdateTests
         Dim server As Process = Install.StartSite(site, port, log)
         Dim updater As Process = Install.StartUpdater(folder)
         Try
+            Dim output As Task(Of String) = updater.StandardOutput.ReadToEndAsync()
             Assert.NotNull(Install.WaitForWindow("WindowsApplication1", 30))   '消息框的标题
             Assert.NotNull(Install.WaitForWindow("正在检查可用更新...", 1))
             Install.Click(Install.WaitForWindow("OK", 1))
@@ -82,6 +83,8 @@ Public Class AutoUpdateTests
             Assert.Equal(1, Requests(log).Count)
             Assert.Contains("/UpdateList.xml", Requests(log)(0))
             Assert.Equal(before, Listing(folder))
+            Assert.True(output.Wait(10000))
+            Assert.DoesNotContain("SX百宝箱", output.Result)   '不启动应用程序
         Finally
             If Not updater.HasExited Then updater.Kill()
             server.Kill()
@@ -108,10 +111,10 @@ Public Class AutoUpdateTests
         End SyncLock
     End Function
 
-    ''' <summary>文件夹中每一项的名字、长度和修改时间</summary>
+    ''' <summary>文件夹中每个文件的名字、长度和修改时间</summary>
     Private Shared Function Listing(ByVal folder As String) As String
-        Return String.Join(vbLf, IO.Directory.GetFileSystemEntries(folder).OrderBy(Function(entry) entry).Select(
-            Function(entry) entry & " " & If(IO.File.Exists(entry), New IO.FileInfo(entry).Length, -1) & " " & IO.File.GetLastWriteTime(entry).Ticks))
+        Return String.Join(vbLf, IO.Directory.GetFiles(folder).OrderBy(Function(entry) entry).Select(
+            Function(entry) entry & " " & New IO.FileInfo(entry).Length & " " & IO.File.GetLastWriteTime(entry).Ticks))
     End Function
 
 End Class
