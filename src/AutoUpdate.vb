@@ -307,6 +307,7 @@ Public Class AutoUpdate
 
         If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length > 1 Then
             Me.Dispose()
+            Exit Sub
         End If
         Me.get_serverurl()
 
