@@ -294,7 +294,7 @@ Public Class AutoUpdate
 
 
 #Region "界面和事件  ,仅供参考"
-    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub AutoUpdate_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         If t IsNot Thread.CurrentThread And (t.ThreadState = Threading.ThreadState.Running Or t.ThreadState = Threading.ThreadState.WaitSleepJoin) Then
             e.Cancel = True
         Else
@@ -303,7 +303,7 @@ Public Class AutoUpdate
         End If
     End Sub
     ''用于检查是否重复执行该程序
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub AutoUpdate_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length > 1 Then
             Me.Dispose()
