@@ -69,7 +69,7 @@ Public Class AutoUpdate
         End If
         Me.Label2.Text = "当前版本：" & Getcurversion(Application.StartupPath & "\" & UPdateDataSet.Tables("file").Rows(0).Item("target"))
         Me.Label3.Text = "服务器版本：" & UPdateDataSet.Tables("file").Rows(0).Item("version")
-        ChkAlldownloadbtye()
+        ChkAlldownloadbyte()
     End Sub
 
     ''真正开始下载    
@@ -88,7 +88,7 @@ Public Class AutoUpdate
         PictureBox1.Image = My.Resources.Link
         Me.LblStatus.Text = "正在下载更新文件..."
 
-        Dim lenght As Long
+        Dim length As Long
         Dim downurladdress As String = ""
         Dim fs As System.IO.FileStream
         Dim i As Integer, n As Integer
@@ -121,16 +121,16 @@ Public Class AutoUpdate
                 req = System.Net.WebRequest.Create(downurladdress)
                 resp = req.GetResponse()
                 s = wc.OpenRead(downurladdress)
-                lenght = buffer.Length
-                ProgressCdownload.Maximum = lenght
+                length = buffer.Length
+                ProgressCdownload.Maximum = length
                 ProgressCdownload.Value = 0
 
                 Do While UPdateDataSet.Tables("file").Rows(i).Item("filelength") > 0
-                    n = s.Read(buffer, starti, CInt(lenght))
+                    n = s.Read(buffer, starti, CInt(length))
 
                     If n = 0 Then Exit Do
                     starti = starti + n
-                    lenght = lenght - n
+                    length = length - n
                     ProgressCdownload.Value += n
                     Progressdownload.Value += n
                     If Progressdownload.Value > 1048576 Then
@@ -163,7 +163,7 @@ Public Class AutoUpdate
         Startexe()
     End Sub
     ''检查全部下载文件的字节数 
-    Private Sub ChkAlldownloadbtye()
+    Private Sub ChkAlldownloadbyte()
         If UPdateDataSet.Tables.Count = 0 Then
             PictureBox1.Image = My.Resources._error
             Me.LblStatus.Text = "检查可更新版本失败..."
