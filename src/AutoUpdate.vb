@@ -218,10 +218,8 @@ Public Class AutoUpdate
     End Sub
     ''获取当前版本号，只适用操作对象为应用程序的情况，文件需要更换动态库为VB的，一般在起始文件夹里面获取时直接用比较文件日期法来筛选    
     Private Function Getcurversion(ByVal filepath As String) As String
-        Dim thisversion As String
         Try
-            thisversion = FileVersionInfo.GetVersionInfo(filepath).FileVersion.ToString
-            Getcurversion = thisversion
+            Getcurversion = FileVersionInfo.GetVersionInfo(filepath).FileVersion
         Catch ex As Exception
             Getcurversion = Nothing
         End Try
