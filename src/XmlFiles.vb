@@ -49,8 +49,7 @@ Public Class XmlFiles
     Function FindNode(ByVal xPath As String) As XmlNode
 
         ' Nothing when no node matches.
-        Dim xNode As XmlNode = SelectSingleNode(xPath) '此函数，从基类派生而来
-        Return xNode
+        Return SelectSingleNode(xPath) '此函数，从基类派生而来
     End Function
 
     ''' <summary>
@@ -60,8 +59,7 @@ Public Class XmlFiles
     ''' <returns></returns>
     ''' <remarks></remarks>
     Function GetNodeValue(ByVal xPath As String) As String
-        Dim xNode As XmlNode = SelectSingleNode(xPath) '此函数，从基类派生而来
-        Return xNode?.InnerText
+        Return SelectSingleNode(xPath)?.InnerText '此函数，从基类派生而来
 
     End Function
 
@@ -73,8 +71,7 @@ Public Class XmlFiles
     ''' <remarks></remarks>
     Function GetNodeList(ByVal xPath As String) As XmlNodeList
         ' Only direct children of the first match are returned, not deeper descendants.
-        Dim xNodelist As XmlNodeList = SelectSingleNode(xPath)?.ChildNodes
-        Return xNodelist
+        Return SelectSingleNode(xPath)?.ChildNodes
     End Function
 
 #End Region
